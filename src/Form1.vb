@@ -277,21 +277,22 @@ Public Class Form1
                 ' The instrument byte follows the note byte. It is read first so any instrument
                 ' change is emitted before the note.
                 ptr += 2
-                If (data(ptr) <> 0) Then
+                tempValue = data(ptr)
+                If (tempValue <> 0) Then
                     ' Instrument numbers in the file start at 1. A value of 0 stays 0, and values
                     ' above 8 clamp to 7.
-                    data(ptr) -= 1
+                    tempValue -= 1
                 End If
-                If data(ptr) > 7 Then
-                    data(ptr) = 7
+                If tempValue > 7 Then
+                    tempValue = 7
                 End If
                 ' lastNote holds the last instrument per channel. It starts at &HFF, above any
                 ' clamped value, so the first instrument on each channel is always emitted.
                 ' Example: instrument 4 in the file on channel 1 becomes 3, giving &H60 + &H10 + 1
                 ' = &H71.
-                If (lastNote(flag) <> data(ptr)) Then
-                    lastNote(flag) = data(ptr)
-                    hmusFile(w) = (CByte(data(ptr) << 5) + &H10 + flag)
+                If (lastNote(flag) <> tempValue) Then
+                    lastNote(flag) = tempValue
+                    hmusFile(w) = (CByte(tempValue << 5) + &H10 + flag)
                     w += 1
                 End If
                 ptr -= 1
@@ -304,13 +305,13 @@ Public Class Form1
                 Else
                     ' Notes below &H30 get a prefix byte 3 and are raised by &H20 before
                     ' conversion.
-                    If data(ptr) < 48 Then          'These are for VN2 instruments
+                    tempValue = data(ptr)
+                    If tempValue < 48 Then          'These are for VN2 instruments
                         hmusFile(w) = &H3           'Extra byte for instrument selection
                         w += 1
-                        tempValue = data(ptr) + &H20
-                        data(ptr) = tempValue
+                        tempValue += &H20
                     End If
-                    hmusFile(w) = ConvertNote(data(ptr)) + flag
+                    hmusFile(w) = ConvertNote(tempValue) + flag
                     w += 1
                     ptr += 1
                 End If
@@ -354,10 +355,9 @@ Public Class Form1
                     If data(ptr) = 8 Then              'A4 = ABx or A0, must be translated
                         hmusFile(w) = 3     'one extra byte besides 3
                         w += 1
-                        ptr += 1        'set ptr to x
                         ' Only the high bit of the info byte picks the code, and the info byte
                         ' itself is not written.
-                        If data(ptr) > &H7F Then
+                        If data(ptr + 1) > &H7F Then
                             hmusFile(w) = 24 + flag
                         Else
                             hmusFile(w) = 40 + flag
@@ -367,16 +367,14 @@ Public Class Form1
                     If (data(ptr) = &H12) Then              'B4 = DDx or D0
                         hmusFile(w) = 3      'one extra byte besides 3
                         w += 1
-                        ptr += 1         'set ptr to x
                         hmusFile(w) = 56 + flag
                         w += 1
                     End If
                     If (data(ptr) = 5 Or data(ptr) = 6) Then      'E4 = ExA (portamentos)
                         hmusFile(w) = 3      'one extra byte besides 3
                         w += 1
-                        ptr += 1             'set ptr to x
                         ' The top two bits of the info byte are kept alongside the channel.
-                        hmusFile(w) = (data(ptr) And &HC0) Or flag Or 72
+                        hmusFile(w) = (data(ptr + 1) And &HC0) Or flag Or 72
                         w += 1
                     End If
                     ptr += 1
