@@ -57,7 +57,7 @@ Partial Class Form1
         '
         Me.SaveFileDialog1.DefaultExt = "hmus"
         Me.SaveFileDialog1.FileName = "eraseme.hmus"
-        Me.SaveFileDialog1.Filter = "HMUS(*.hmus)|""*.hmus|All(*.*)|*.*"
+        Me.SaveFileDialog1.Filter = "HMUS(*.hmus)|*.hmus|All(*.*)|*.*"
         '
         'PrintDialog1
         '

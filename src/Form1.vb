@@ -205,10 +205,10 @@ Public Class Form1
             For spoint = 0 To numOrders - 1
                 s3mFileInfo = My.Computer.FileSystem.GetFileInfo(SaveFileDialog1.FileName)
                 ' Each order's offset is the output length before its pattern is appended. &HFF
-                ' entries get an offset but write nothing.
+                ' and &HFE entries get an offset but write nothing.
                 p2s(spoint) = s3mFileInfo.Length
                 do_loop = s3m(96 + spoint)
-                If (do_loop <> &HFF) Then
+                If (do_loop <> &HFF And do_loop <> &HFE) Then
                     noePtr3 = noePtr + (do_loop * 2)
                     noePtr3 = ((s3m(noePtr3) + (s3m(noePtr3 + 1) * 256))) * 16
                     ParsePattern(noePtr3, s3m, p2s)
@@ -279,8 +279,8 @@ Public Class Form1
                 ptr += 2
                 tempValue = data(ptr)
                 If (tempValue <> 0) Then
-                    ' Instrument numbers in the file start at 1. A value of 0 stays 0, and values
-                    ' above 8 clamp to 7.
+                    ' Instrument numbers in the file start at 1. A value of 0 keeps the channel's
+                    ' instrument, and values above 8 clamp to 7.
                     tempValue -= 1
                 End If
                 If tempValue > 7 Then
@@ -290,7 +290,7 @@ Public Class Form1
                 ' clamped value, so the first instrument on each channel is always emitted.
                 ' Example: instrument 4 in the file on channel 1 becomes 3, giving &H60 + &H10 + 1
                 ' = &H71.
-                If (lastNote(flag) <> tempValue) Then
+                If (data(ptr) <> 0 And lastNote(flag) <> tempValue) Then
                     lastNote(flag) = tempValue
                     hmusFile(w) = (CByte(tempValue << 5) + &H10 + flag)
                     w += 1

@@ -31,9 +31,9 @@ Public Class RuleTests
     <Fact>
     Public Sub ParsePatternWritesOnlyChangedInstrumentsAndVolumes()
         ' Instrument 1 and volume 33 (nibble 8), both again, then instrument 2 with volume 0,
-        ' &HFE re-emitting the instrument, and a break that drops the rest.
-        Assert.Equal(Hex("10 64 88 00 64 00 30 64 08 00 30 00"),
-                     Parse("60 40 01 21 00 60 40 01 21 00 60 40 02 00 00 20 FE 02 00 80 03 00 00 21 40 01"))
+        ' &HFE re-emitting the instrument, instrument 0 keeping it, and a break that drops the rest.
+        Assert.Equal(Hex("10 64 88 00 64 00 30 64 08 00 30 00 03 6C 00"),
+                     Parse("60 40 01 21 00 60 40 01 21 00 60 40 02 00 00 20 FE 02 00 20 21 00 00 80 03 00 00 21 40 01"))
     End Sub
 
     <Fact>
