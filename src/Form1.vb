@@ -41,12 +41,9 @@ Public Class Form1
 
         Dim s3m As Byte()   'array for s3m file to read, variable sized
         Dim scrm As String = ""
-        Dim filehmus As Byte()
         Dim header As Byte()    'header to write, 16 Bytes
-        Dim nameHMUS() As Byte  'not used
         Dim seqSize As Byte()
-        Dim filetrailer As Byte()
-        Dim noePtr, noiPtr, npaPtr As Long
+        Dim noiPtr, npaPtr As Long
         Dim spoint As Long
         Dim nois As Integer
         Dim numOrders As Integer
@@ -56,17 +53,13 @@ Public Class Form1
         Dim do_loop As Byte
         Dim seqArray As Integer = 1
         Dim prev_speed As Integer = 60
-        Dim instrBytes() As Byte    'not used
         Dim instrArray() As Integer
         Dim instrptr As Integer
         Dim instruments(,) As Integer
 
         nois = 2
-        ReDim nameHMUS(15)
         header = New Byte(15) {}
-        instrBytes = New Byte(1) {}
         instrArray = New Integer(3) {}
-        filetrailer = New Byte(64000) {}
         seqSize = New Byte(1) {}
         seqSize(0) = 2
         seqSize(1) = 2
@@ -76,7 +69,6 @@ Public Class Form1
         'open s3m and logic
         If OpenFileDialog1.FileName <> "" Then
             s3m = My.Computer.FileSystem.ReadAllBytes(OpenFileDialog1.FileName)
-            filehmus = My.Computer.FileSystem.ReadAllBytes(OpenFileDialog1.FileName)
 
 
             'Copy the 16 byte string array (title)
@@ -92,8 +84,6 @@ Public Class Form1
             If scrm <> "SCRM" Then
                 MessageBox.Show("Not An SCRM File", "Conversion Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
                 Exit Sub
-            Else
-                scrm = scrm
             End If
 
             '16 bytes should be copied now
@@ -195,7 +185,6 @@ Public Class Form1
             StorePatternStart()
 
             'Read orders and patterns from s3m (nixing 255/ADS/254) and write to .hmus with pointers
-            noePtr = 96 + numOrders + (noInstruments * 2)
             Dim p2s(numOrders) As Long
             Dim s3mFileInfo As FileInfo
 
@@ -209,7 +198,7 @@ Public Class Form1
                 p2s(spoint) = s3mFileInfo.Length
                 do_loop = s3m(96 + spoint)
                 If (do_loop <> &HFF And do_loop <> &HFE) Then
-                    noePtr3 = noePtr + (do_loop * 2)
+                    noePtr3 = npaPtr + (do_loop * 2)
                     noePtr3 = ((s3m(noePtr3) + (s3m(noePtr3 + 1) * 256))) * 16
                     ParsePattern(noePtr3, s3m, p2s)
                 End If
