@@ -121,7 +121,7 @@ Public Class Form1
             ReDim instruments(noInstruments, 4)
             For spoint = 0 To noInstruments - 1
                 ' Stored pointers count 16-byte units, and multiplying gives a byte offset.
-                instrptr = ((s3m(noiPtr + spoint * 2) + (s3m(noiPtr + 1 + spoint * 2) * 256))) * 16
+                instrptr = (s3m(noiPtr + spoint * 2) + (s3m(noiPtr + 1 + spoint * 2) * 256)) * 16
                 instruments(spoint, 1) = s3m(instrptr + 16) + (s3m(instrptr + 17) * 256)
                 instruments(spoint, 2) = s3m(instrptr + 20) + (s3m(instrptr + 21) * 256)
                 ' A zero flags byte makes the loop start equal the length.
@@ -147,7 +147,7 @@ Public Class Form1
             ' This overwrites any existing output. Every later write appends, so the call order
             ' below fixes the layout.
             My.Computer.FileSystem.WriteAllBytes(SaveFileDialog1.FileName, header, False)
-            SaveInt((seqArray))    'change 96
+            SaveInt(seqArray)    'change 96
             SaveInt(nois)     'hmus first song
             SaveInt(0)    'no loop
             SaveInt(0)
@@ -156,7 +156,7 @@ Public Class Form1
                 s3m(49) = 48
             End If
             ' Example: speed 6 at tempo 125 gives 6 * 1250 / 125 = 60.
-            prev_speed = CInt(((s3m(49)) * 1250) / s3m(50))
+            prev_speed = CInt(s3m(49) * 1250 / s3m(50))
             SaveInt(prev_speed)
             SaveInt(0)
             SaveInt(0)
@@ -173,10 +173,10 @@ Public Class Form1
             'write all the samples
             For spoint = 0 To noInstruments - 1
 
-                instrptr = ((s3m(noiPtr + spoint * 2) + (s3m(noiPtr + 1 + spoint * 2) * 256))) * 16
+                instrptr = (s3m(noiPtr + spoint * 2) + (s3m(noiPtr + 1 + spoint * 2) * 256)) * 16
                 ' The sample data offset comes from bytes 14 and 15 of the instrument header, also
                 ' in 16-byte units.
-                instrptr = ((s3m(instrptr + 14) + (s3m(instrptr + 15) * 256))) * 16
+                instrptr = (s3m(instrptr + 14) + (s3m(instrptr + 15) * 256)) * 16
                 SaveSample(instruments(spoint, 1), instrptr, s3m)
             Next
 
@@ -199,7 +199,7 @@ Public Class Form1
                 do_loop = s3m(96 + spoint)
                 If (do_loop <> &HFF And do_loop <> &HFE) Then
                     noePtr3 = npaPtr + (do_loop * 2)
-                    noePtr3 = ((s3m(noePtr3) + (s3m(noePtr3 + 1) * 256))) * 16
+                    noePtr3 = (s3m(noePtr3) + (s3m(noePtr3 + 1) * 256)) * 16
                     ParsePattern(noePtr3, s3m, p2s)
                 End If
             Next
@@ -281,7 +281,7 @@ Public Class Form1
                 ' = &H71.
                 If (data(ptr) <> 0 And lastNote(flag) <> tempValue) Then
                     lastNote(flag) = tempValue
-                    hmusFile(w) = (CByte(tempValue << 5) + &H10 + flag)
+                    hmusFile(w) = (tempValue << 5) + &H10 + flag
                     w += 1
                 End If
                 ptr -= 1
@@ -318,7 +318,7 @@ Public Class Form1
                             tempValue -= 1
                             ' Volume 1 to 64 becomes a nibble in the high four bits. Example: 64
                             ' gives 63 >> 2 = 15, written as &HF0 + 8 + channel. Volume 0 stays 0.
-                            tempValue = CByte(tempValue >> 2) << 4
+                            tempValue = (tempValue >> 2) << 4
                         End If
                         hmusFile(w) = tempValue + 8 + flag
                         w += 1
