@@ -227,9 +227,9 @@ Public Class Form1
 
     Private Sub ParsePattern(ByVal ptr As Long, ByRef data As Byte(), ByRef orderStarts As Long())
         Dim packed As Byte    'the decoded byte read is here
-        Dim flag As Byte      'channel of the packed byte
+        Dim channel As Byte      'channel of the packed byte
         Dim hmusFile(10240) As Byte
-        Dim lastNote As Byte() = New Byte(3) {}
+        Dim lastInstrument As Byte() = New Byte(3) {}
         Dim numberOfBytes As Integer
         Dim w As Integer = 0
         Dim current_volume() As Byte
@@ -238,10 +238,10 @@ Public Class Form1
         ' The loop treats this count as including the two length bytes themselves.
         numberOfBytes = (data(ptr) + (data(ptr + 1) * 256))  'total number of bytes in the pattern
         current_volume = New Byte(3) {}
-        lastNote(0) = &HFF
-        lastNote(1) = &HFF
-        lastNote(2) = &HFF
-        lastNote(3) = &HFF
+        lastInstrument(0) = &HFF
+        lastInstrument(1) = &HFF
+        lastInstrument(2) = &HFF
+        lastInstrument(3) = &HFF
         current_volume(0) = 0
         current_volume(1) = 0
         current_volume(2) = 0
@@ -252,8 +252,8 @@ Public Class Form1
         For ptr = ptr + 2 To ptr + numberOfBytes - 1  'remember vb loop ends are inclusive
             packed = data(ptr)
             ' Only the low two bits are kept, so channels 4 and up share the four slots of
-            ' lastNote and current_volume.
-            flag = packed And 3
+            ' lastInstrument and current_volume.
+            channel = packed And 3
 
             'go to next
             If packed = 0 Then
@@ -275,20 +275,20 @@ Public Class Form1
                 If tempValue > 7 Then
                     tempValue = 7
                 End If
-                ' lastNote holds the last instrument per channel. It starts at &HFF, above any
+                ' lastInstrument holds the last instrument per channel. It starts at &HFF, above any
                 ' clamped value, so the first instrument on each channel is always emitted.
                 ' Example: instrument 4 in the file on channel 1 becomes 3, giving &H60 + &H10 + 1
                 ' = &H71.
-                If (data(ptr) <> 0 And lastNote(flag) <> tempValue) Then
-                    lastNote(flag) = tempValue
-                    hmusFile(w) = (tempValue << 5) + &H10 + flag
+                If (data(ptr) <> 0 And lastInstrument(channel) <> tempValue) Then
+                    lastInstrument(channel) = tempValue
+                    hmusFile(w) = (tempValue << 5) + &H10 + channel
                     w += 1
                 End If
                 ptr -= 1
                 ' &HFE in the note byte re-emits the channel's current instrument code instead of
                 ' a note.
                 If data(ptr) = &HFE Then
-                    hmusFile(w) = ((lastNote(flag) << 5) + &H10 + flag)
+                    hmusFile(w) = ((lastInstrument(channel) << 5) + &H10 + channel)
                     w += 1
                     ptr += 1
                 Else
@@ -300,7 +300,7 @@ Public Class Form1
                         w += 1
                         tempValue += &H20
                     End If
-                    hmusFile(w) = ConvertNote(tempValue) + flag
+                    hmusFile(w) = ConvertNote(tempValue) + channel
                     w += 1
                     ptr += 1
                 End If
@@ -312,15 +312,15 @@ Public Class Form1
                     tempValue = data(ptr)
                     ' Nothing is written while the channel's volume is unchanged. Slots start at
                     ' 0, so a leading volume of 0 is never written.
-                    If (tempValue <> current_volume(flag)) Then
-                        current_volume(flag) = tempValue
+                    If (tempValue <> current_volume(channel)) Then
+                        current_volume(channel) = tempValue
                         If (tempValue > 0) Then
                             tempValue -= 1
                             ' Volume 1 to 64 becomes a nibble in the high four bits. Example: 64
                             ' gives 63 >> 2 = 15, written as &HF0 + 8 + channel. Volume 0 stays 0.
                             tempValue = (tempValue >> 2) << 4
                         End If
-                        hmusFile(w) = tempValue + 8 + flag
+                        hmusFile(w) = tempValue + 8 + channel
                         w += 1
                     End If
                 End If
@@ -347,23 +347,23 @@ Public Class Form1
                         ' Only the high bit of the info byte picks the code, and the info byte
                         ' itself is not written.
                         If data(ptr + 1) > &H7F Then
-                            hmusFile(w) = 24 + flag
+                            hmusFile(w) = 24 + channel
                         Else
-                            hmusFile(w) = 40 + flag
+                            hmusFile(w) = 40 + channel
                         End If
                         w += 1
                     End If
                     If (data(ptr) = &H12) Then              'B4 = DDx or D0
                         hmusFile(w) = 3      'one extra byte besides 3
                         w += 1
-                        hmusFile(w) = 56 + flag
+                        hmusFile(w) = 56 + channel
                         w += 1
                     End If
                     If (data(ptr) = 5 Or data(ptr) = 6) Then      'E4 = ExA (portamentos)
                         hmusFile(w) = 3      'one extra byte besides 3
                         w += 1
                         ' The top two bits of the info byte are kept alongside the channel.
-                        hmusFile(w) = (data(ptr + 1) And &HC0) Or flag Or 72
+                        hmusFile(w) = (data(ptr + 1) And &HC0) Or channel Or 72
                         w += 1
                     End If
                     ptr += 1
