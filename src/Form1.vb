@@ -186,16 +186,16 @@ Public Class Form1
 
             'Read orders and patterns from s3m (nixing 255/ADS/254) and write to .hmus with pointers
             Dim p2s(numOrders) As Long
-            Dim s3mFileInfo As FileInfo
+            Dim hmusFileInfo As FileInfo
 
-            s3mFileInfo = My.Computer.FileSystem.GetFileInfo(SaveFileDialog1.FileName)
+            hmusFileInfo = My.Computer.FileSystem.GetFileInfo(SaveFileDialog1.FileName)
 
-            p2s(0) = s3mFileInfo.Length
+            p2s(0) = hmusFileInfo.Length
             For spoint = 0 To numOrders - 1
-                s3mFileInfo = My.Computer.FileSystem.GetFileInfo(SaveFileDialog1.FileName)
+                hmusFileInfo = My.Computer.FileSystem.GetFileInfo(SaveFileDialog1.FileName)
                 ' Each order's offset is the output length before its pattern is appended. &HFF
                 ' and &HFE entries get an offset but write nothing.
-                p2s(spoint) = s3mFileInfo.Length
+                p2s(spoint) = hmusFileInfo.Length
                 do_loop = s3m(96 + spoint)
                 If (do_loop <> &HFF And do_loop <> &HFE) Then
                     noePtr3 = npaPtr + (do_loop * 2)
@@ -213,15 +213,15 @@ Public Class Form1
     End Sub
 
     Private Sub StorePatternStart()
-        Dim nameHMUS As Byte()
-        Dim s3mFileInfo As FileInfo
+        Dim hmusBytes As Byte()
+        Dim hmusFileInfo As FileInfo
 
-        s3mFileInfo = My.Computer.FileSystem.GetFileInfo(SaveFileDialog1.FileName)
-        Dim length As Long = s3mFileInfo.Length
-        nameHMUS = My.Computer.FileSystem.ReadAllBytes(SaveFileDialog1.FileName)
-        nameHMUS(16) = length And &HFF
-        nameHMUS(17) = (length And &HFF00) >> 8
-        My.Computer.FileSystem.WriteAllBytes(SaveFileDialog1.FileName, nameHMUS, False)
+        hmusFileInfo = My.Computer.FileSystem.GetFileInfo(SaveFileDialog1.FileName)
+        Dim length As Long = hmusFileInfo.Length
+        hmusBytes = My.Computer.FileSystem.ReadAllBytes(SaveFileDialog1.FileName)
+        hmusBytes(16) = length And &HFF
+        hmusBytes(17) = (length And &HFF00) >> 8
+        My.Computer.FileSystem.WriteAllBytes(SaveFileDialog1.FileName, hmusBytes, False)
     End Sub
     'parse patterns
 
@@ -380,11 +380,11 @@ Public Class Form1
             ' The jump target replaces bytes 18 and 19 of the header, which held the first-song
             ' word. With several jumps the last nonzero one wins.
             If (next_order <> 0) Then
-                Dim nameHMUS As Byte()
-                nameHMUS = My.Computer.FileSystem.ReadAllBytes(SaveFileDialog1.FileName)
-                nameHMUS(18) = next_order And &HFF
-                nameHMUS(19) = next_order >> 8
-                My.Computer.FileSystem.WriteAllBytes(SaveFileDialog1.FileName, nameHMUS, False)
+                Dim hmusBytes As Byte()
+                hmusBytes = My.Computer.FileSystem.ReadAllBytes(SaveFileDialog1.FileName)
+                hmusBytes(18) = next_order And &HFF
+                hmusBytes(19) = next_order >> 8
+                My.Computer.FileSystem.WriteAllBytes(SaveFileDialog1.FileName, hmusBytes, False)
             End If
 
     End Sub
@@ -434,37 +434,37 @@ Public Class Form1
     End Function
     'save int to disk (hmus file)
     Private Sub SaveInt(ByVal x As Integer)
-        Dim nameHMUS As Byte()
-        nameHMUS = New Byte(1) {}
+        Dim hmusBytes As Byte()
+        hmusBytes = New Byte(1) {}
         ' Values above &HFFFF are written as &HFFFF. Words are little-endian.
         If x > &HFFFF Then 'allow for max sample size
             x = &HFFFF
         End If
-        nameHMUS(0) = x Mod &H100
-        nameHMUS(1) = x \ &H100
-        My.Computer.FileSystem.WriteAllBytes(SaveFileDialog1.FileName, nameHMUS, True)
+        hmusBytes(0) = x Mod &H100
+        hmusBytes(1) = x \ &H100
+        My.Computer.FileSystem.WriteAllBytes(SaveFileDialog1.FileName, hmusBytes, True)
     End Sub
 
-    Private Sub SaveSample(ByVal length As Integer, ByVal start As Long, ByRef instrument As Byte())
-        Dim nameHMUS As Byte()
+    Private Sub SaveSample(ByVal length As Integer, ByVal start As Long, ByRef s3m As Byte())
+        Dim hmusBytes As Byte()
         Dim qq, w As Integer
         ' An odd length drops the last sample, and a length of 0 writes nothing.
-        nameHMUS = New Byte((length >> 1) - 1) {}
+        hmusBytes = New Byte((length >> 1) - 1) {}
         w = 0
         For qq = 0 To ((length >> 1) - 1) Step 1
             ' Dividing by &H11 maps 0..255 onto 0..15. The first sample goes in the low nibble and
             ' the second in the high. Example: &H80 and &HFF give 7 and 15, stored as &HF7.
-            nameHMUS(qq) = instrument(start + w) \ &H11
+            hmusBytes(qq) = s3m(start + w) \ &H11
             w += 1
-            nameHMUS(qq) = nameHMUS(qq) Or (instrument(start + w) \ &H11) << 4
+            hmusBytes(qq) = hmusBytes(qq) Or (s3m(start + w) \ &H11) << 4
             w += 1
         Next
-        My.Computer.FileSystem.WriteAllBytes(SaveFileDialog1.FileName, nameHMUS, True)
+        My.Computer.FileSystem.WriteAllBytes(SaveFileDialog1.FileName, hmusBytes, True)
     End Sub
     Private Sub SaveInstruments(ByVal instruments As Integer, ByVal instrArray() As Integer)
-        Dim nameHMUS As Byte()
+        Dim hmusBytes As Byte()
         Dim tt, ss As Integer
-        nameHMUS = New Byte(7) {}
+        hmusBytes = New Byte(7) {}
         ss = 0
         For tt = 0 To 3 Step 1
             ' Values above 65536 are written as 0. Each entry is four little-endian words: offset,
@@ -472,12 +472,12 @@ Public Class Form1
             If instrArray(tt) > 65536 Then
                 instrArray(tt) = 0
             End If
-            nameHMUS(ss) = instrArray(tt) Mod 256
+            hmusBytes(ss) = instrArray(tt) Mod 256
             ss += 1
-            nameHMUS(ss) = instrArray(tt) \ 256
+            hmusBytes(ss) = instrArray(tt) \ 256
             ss += 1
         Next
-        My.Computer.FileSystem.WriteAllBytes(SaveFileDialog1.FileName, nameHMUS, True)
+        My.Computer.FileSystem.WriteAllBytes(SaveFileDialog1.FileName, hmusBytes, True)
     End Sub
 
     'save converted file button
