@@ -42,27 +42,27 @@ Public Class Form1
         Dim s3m As Byte()   'array for s3m file to read, variable sized
         Dim scrm As String = ""
         Dim header As Byte()    'header to write, 16 Bytes
-        Dim seqSize As Byte()
+        Dim fileTrailer As Byte()
         Dim noiPtr, npaPtr As Long
         Dim spoint As Long
-        Dim nois As Integer
+        Dim firstSong As Integer
         Dim numOrders As Integer
         Dim noInstruments As Integer
-        Dim noePtr3 As Long
+        Dim patternPtr As Long
         Dim noPatterns As Integer
-        Dim do_loop As Byte
-        Dim seqArray As Integer = 1
+        Dim order As Byte
+        Dim patternStart As Integer = 1
         Dim prev_speed As Integer = 60
         Dim instrArray() As Integer
         Dim instrptr As Integer
         Dim instruments(,) As Integer
 
-        nois = 2
+        firstSong = 2
         header = New Byte(15) {}
         instrArray = New Integer(3) {}
-        seqSize = New Byte(1) {}
-        seqSize(0) = 2
-        seqSize(1) = 2
+        fileTrailer = New Byte(1) {}
+        fileTrailer(0) = 2
+        fileTrailer(1) = 2
         OpenFileDialog1.FileName = ""
         OpenFileDialog1.ShowDialog()
 
@@ -141,14 +141,14 @@ Public Class Form1
                 ' samples at 64 put the next instrument at 564.
                 instruments(spoint, 0) = instruments(spoint - 1, 0) + (instruments(spoint - 1, 1) >> 1)
             Next
-            seqArray = instruments(spoint - 1, 0) + instruments(spoint - 1, 1)
+            patternStart = instruments(spoint - 1, 0) + instruments(spoint - 1, 1)
             ' Only the file name is kept, so the output lands in the current working directory.
             SaveFileDialog1.FileName = GetFileNameWithoutExtension(OpenFileDialog1.FileName) + ".hmus"
             ' This overwrites any existing output. Every later write appends, so the call order
             ' below fixes the layout.
             My.Computer.FileSystem.WriteAllBytes(SaveFileDialog1.FileName, header, False)
-            SaveInt(seqArray)    'change 96
-            SaveInt(nois)     'hmus first song
+            SaveInt(patternStart)    'change 96
+            SaveInt(firstSong)     'hmus first song
             SaveInt(0)    'no loop
             SaveInt(0)
 
@@ -181,31 +181,31 @@ Public Class Form1
             Next
 
             ' This must run after all samples are written. Bytes 16 and 17 get the current file
-            ' length (the start of pattern data), replacing the word written from seqArray.
+            ' length (the start of pattern data), replacing the word written from patternStart.
             StorePatternStart()
 
             'Read orders and patterns from s3m (nixing 255/ADS/254) and write to .hmus with pointers
-            Dim p2s(numOrders) As Long
+            Dim orderStarts(numOrders) As Long
             Dim hmusFileInfo As FileInfo
 
             hmusFileInfo = My.Computer.FileSystem.GetFileInfo(SaveFileDialog1.FileName)
 
-            p2s(0) = hmusFileInfo.Length
+            orderStarts(0) = hmusFileInfo.Length
             For spoint = 0 To numOrders - 1
                 hmusFileInfo = My.Computer.FileSystem.GetFileInfo(SaveFileDialog1.FileName)
                 ' Each order's offset is the output length before its pattern is appended. &HFF
                 ' and &HFE entries get an offset but write nothing.
-                p2s(spoint) = hmusFileInfo.Length
-                do_loop = s3m(96 + spoint)
-                If (do_loop <> &HFF And do_loop <> &HFE) Then
-                    noePtr3 = npaPtr + (do_loop * 2)
-                    noePtr3 = (s3m(noePtr3) + (s3m(noePtr3 + 1) * 256)) * 16
-                    ParsePattern(noePtr3, s3m, p2s)
+                orderStarts(spoint) = hmusFileInfo.Length
+                order = s3m(96 + spoint)
+                If (order <> &HFF And order <> &HFE) Then
+                    patternPtr = npaPtr + (order * 2)
+                    patternPtr = (s3m(patternPtr) + (s3m(patternPtr + 1) * 256)) * 16
+                    ParsePattern(patternPtr, s3m, orderStarts)
                 End If
             Next
 
             ' Two bytes of 2 end the file after the last pattern.
-            My.Computer.FileSystem.WriteAllBytes(SaveFileDialog1.FileName, seqSize, True)
+            My.Computer.FileSystem.WriteAllBytes(SaveFileDialog1.FileName, fileTrailer, True)
 
             MessageBox.Show("Conversion Complete", "STATUS", MessageBoxButtons.OK, MessageBoxIcon.Information)
             End
